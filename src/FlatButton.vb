@@ -47,7 +47,7 @@ Partial Public Class FlatButton
         Me.SetStyle(ControlStyles.AllPaintingInWmPaint, True)
 
         _backcolor = Color.FromKnownColor(KnownColor.Control)
-        _bordercolor = Color.FromKnownColor(KnownColor.Control)
+        BorderColor = Color.FromKnownColor(KnownColor.Control)
         _bordercolorFocus = Color.FromArgb(CType(10, Byte), CType(36, Byte), CType(106, Byte))
 
         _backcolorFocus = Color.FromArgb(CType(182, Byte), CType(189, Byte), CType(210, Byte))
@@ -345,6 +345,7 @@ Partial Public Class FlatButton
         ' Set before Click is raised so the SetMouseLeave below keeps the hover look instead of
         ' clearing it.
         keepDown = True
+        If _dialogResult <> DialogResult.None Then Me.ParentForm.DialogResult = _dialogResult
         RaiseEvent Click(Me, e)
 
         SetMouseLeave()
@@ -373,7 +374,7 @@ Partial Public Class FlatButton
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
         ' Only the first "&" in the text counts, and the key is matched without regard to case.
         Dim where As Integer = _text.IndexOf("&")
-        If where > -1 And where < _text.Length Then
+        If where > -1 And where < _text.Length - 1 Then
             Dim nextCharIs As Char = Me._text.Chars(where + 1)
             If Char.ToLower(nextCharIs) = Char.ToLower(charCode) Then
                 Me.PerformClick()
