@@ -35,6 +35,7 @@ Partial Class frmAbout
         '
         'btnOK
         '
+        Me.btnOK.BorderColor = System.Drawing.Color.Black
         Me.btnOK.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnOK.Location = New System.Drawing.Point(100, 64)
         Me.btnOK.Name = "btnOK"
