@@ -108,7 +108,7 @@ Partial Public Class FlatButton
         End Set
     End Property
 
-    <DefaultValue(GetType(Color), "Black")> _
+    <DefaultValue(GetType(Color), "Control")> _
     Public Property BorderColor() As Color
         Get
             Return Me._bordercolor
@@ -290,14 +290,20 @@ Partial Public Class FlatButton
 
     Private Sub NewFlatButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles MyBase.Paint
         If blueBorder Then
-            e.Graphics.DrawRectangle(New Pen(_bordercolorFocus), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using p As New Pen(_bordercolorFocus)
+                e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         Else
-            e.Graphics.DrawRectangle(New Pen(_bordercolor), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using p As New Pen(_bordercolor)
+                e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         End If
         ' Drawn after the normal or focus border, so the group border replaces both while
         ' InGroupBox is set.
         If InGroupBox Then
-            e.Graphics.DrawRectangle(New Pen(_borderOther), 0, 0, Me.Width - 1, Me.Height - 1)
+            Using p As New Pen(_borderOther)
+                e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
+            End Using
         End If
     End Sub
 
@@ -373,8 +379,9 @@ Partial Public Class FlatButton
 
     Protected Overrides Function ProcessMnemonic(ByVal charCode As Char) As Boolean
         ' Only the first "&" in the text counts, and the key is matched without regard to case.
+        ' A disabled or hidden button takes no mnemonic.
         Dim where As Integer = _text.IndexOf("&")
-        If where > -1 And where < _text.Length - 1 Then
+        If Me.Enabled And Me.Visible And where > -1 And where < _text.Length - 1 Then
             Dim nextCharIs As Char = Me._text.Chars(where + 1)
             If Char.ToLower(nextCharIs) = Char.ToLower(charCode) Then
                 Me.PerformClick()
@@ -464,6 +471,8 @@ Partial Public Class FlatButton
         ' The original icon is drawn last at (0,0), so it covers the gray copy and only a
         ' lower-right edge of shadow shows.
         g.DrawImage(image, 0, 0)
+        g.Dispose()
+        b.Dispose()
 
         Return result
 

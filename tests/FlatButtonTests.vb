@@ -169,12 +169,20 @@ Public Class FlatButtonTests
         Dim save As New FlatButton With {.Text = "&Save"}
         Dim trailing As New FlatButton With {.Text = "Save&", .Left = 120}
         Dim f = OnForm(trailing, save)
+        f.Show()
         Dim seen = Clicks(save)
         Assert.Equal(False, Invoke(f, "ProcessMnemonic", "x"c))
         Assert.Equal(True, Invoke(f, "ProcessMnemonic", "s"c))
         Assert.Equal(True, Invoke(f, "ProcessMnemonic", "S"c))
         Assert.Equal(2, seen.Count)
         Assert.Equal(False, Invoke(trailing, "ProcessMnemonic", "s"c))
+        save.Enabled = False
+        Assert.Equal(False, Invoke(f, "ProcessMnemonic", "s"c))
+        save.Enabled = True
+        save.Visible = False
+        Assert.Equal(False, Invoke(f, "ProcessMnemonic", "s"c))
+        Assert.Equal(2, seen.Count)
+        f.Close()
     End Sub
 
     <Fact>
