@@ -48,10 +48,10 @@ Partial Public Class FlatButton
 
         _backcolor = Color.FromKnownColor(KnownColor.Control)
         BorderColor = Color.FromKnownColor(KnownColor.Control)
-        _bordercolorFocus = Color.FromArgb(CType(10, Byte), CType(36, Byte), CType(106, Byte))
+        _bordercolorFocus = Color.FromArgb(10, 36, 106)
 
-        _backcolorFocus = Color.FromArgb(CType(182, Byte), CType(189, Byte), CType(210, Byte))
-        _backcolorDown = Color.FromArgb(CType(133, Byte), CType(146, Byte), CType(181, Byte))
+        _backcolorFocus = Color.FromArgb(182, 189, 210)
+        _backcolorDown = Color.FromArgb(133, 146, 181)
         _borderOther = Color.FromKnownColor(KnownColor.ControlDark)
         _imagemargin = 5
         _text = ""
