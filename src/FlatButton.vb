@@ -166,9 +166,9 @@ Partial Public Class FlatButton
     End Property
 
     ''' <summary>
-    ''' 32 is ContentAlignment.MiddleCenter, which matches the label's designer setting.
+    ''' MiddleCenter matches the label's designer setting.
     ''' </summary>
-    <DefaultValue(32)> _
+    <DefaultValue(ContentAlignment.MiddleCenter)> _
     Public Property TextAlign() As ContentAlignment
         Get
             Return label.TextAlign
