@@ -19,7 +19,7 @@ Partial Public Class FlatButton
     Private _bordercolor As Color
     Private _bordercolorFocus As Color
     Private _bordercolorDefault As Color
-    Private _borderOther As Color 'color to use when this button is in a GroupBox
+    Private _bordercolorGroupFocus As Color 'color to use when this button is in a GroupBox
     Private _imagemargin As Integer
     Private _showFocus As Boolean
     Private _image As Image
@@ -52,7 +52,7 @@ Partial Public Class FlatButton
 
         _backcolorFocus = Color.FromArgb(182, 189, 210)
         _backcolorDown = Color.FromArgb(133, 146, 181)
-        _borderOther = Color.FromKnownColor(KnownColor.ControlDark)
+        _bordercolorGroupFocus = Color.FromKnownColor(KnownColor.ControlDark)
         _imagemargin = 5
         _text = ""
         _showFocus = False
@@ -194,10 +194,10 @@ Partial Public Class FlatButton
     <DefaultValue(GetType(Color), "ControlDark")> _
     Public Property BorderColorGroupFocus() As Color
         Get
-            Return _borderOther
+            Return _bordercolorGroupFocus
         End Get
         Set(ByVal Value As Color)
-            _borderOther = Value
+            _bordercolorGroupFocus = Value
             Me.Invalidate()
         End Set
     End Property
@@ -301,7 +301,7 @@ Partial Public Class FlatButton
         ' Drawn after the normal or focus border, so the group border replaces both while
         ' InGroupBox is set.
         If InGroupBox Then
-            Using p As New Pen(_borderOther)
+            Using p As New Pen(_bordercolorGroupFocus)
                 e.Graphics.DrawRectangle(p, 0, 0, Me.Width - 1, Me.Height - 1)
             End Using
         End If
